@@ -1,0 +1,142 @@
+Imports System.Data.OleDb
+Imports Npgsql
+
+
+Partial Public Module mdlDBUtil
+    Public gcon As Object                   'ADO Connection Object
+    Public gadp As Object                   'Adpter
+    Public gcmd As Object                   'Command Object
+    Public grdr As Object                   'Recorder Object
+    Public gtrn As Object                   'Transaction Object
+    Public gBackUpExt As String
+
+    'DataBase Open
+    Public Sub openDB()
+        Dim strDBConn As String
+
+        Try
+
+            Select Case GINT_DBMODE
+                Case 0                  'Access 2000-2003
+                    gcon = New OleDbConnection
+                    strDBConn = "Provider=Microsoft.Jet.OLEDB.4.0;"
+                    strDBConn = strDBConn & "Data Source=" & GSTR_DBNAME & ";"
+                    strDBConn = strDBConn & "Jet OLEDB:Database Password=" & GSTR_PASS & ";"
+                    strDBConn = strDBConn & "Persist Security Info=False"
+
+                    gcon.ConnectionString = strDBConn
+                    gcon.Open()
+                    gcmd = New OleDbCommand
+                    gcmd.Connection = gcon
+                    ' The adapter is built on the shared command, so its select command uses the
+                    ' same connection.
+                    gadp = New OleDbDataAdapter(CType(gcmd, OleDbCommand))
+
+                Case 2              'Access 2010
+                    ' Nothing
+
+                Case 3              'PostgreSQL 9.2.3
+                    strDBConn = "Server=" & GSTR_DBSERVER & ";"
+                    strDBConn = strDBConn & "Port=5432;"
+                    strDBConn = strDBConn & "Database=" & GSTR_DBNAME & ";"
+                    ' This account keeps its user ID exactly as typed; every other account is
+                    ' lowercased.
+                    If GSTR_DBUSER.ToUpper = "BRAVITRO" Then
+                        strDBConn = strDBConn & "User ID=" & GSTR_DBUSER & ";"
+                    Else
+                        strDBConn = strDBConn & "User ID=" & GSTR_DBUSER.ToLower & ";"
+                    End If
+
+                    strDBConn = strDBConn & "Password=" & GSTR_PASS & ";"
+                    strDBConn = strDBConn & "TimeOut=300;"
+                    strDBConn = strDBConn & "commandTimeOut=600;"
+                    strDBConn = strDBConn & "Encoding=UNICODE;"
+
+                    ' Only an open connection is closed before being replaced; a closed or missing
+                    ' one is simply overwritten.
+                    If IsNothing(gcon) = True OrElse _
+                            InStr(gcon.State.ToString.ToUpper, "OPEN") = 0 Then
+                    Else
+                        closeDB()
+                    End If
+
+                    gcon = New NpgsqlConnection
+                    gcon.ConnectionString = strDBConn
+                    gcon.Open()
+                    gcmd = New NpgsqlCommand
+                    gcmd.Connection = gcon
+                    gadp = New NpgsqlDataAdapter(CType(gcmd, NpgsqlCommand))
+
+                    ' search_path is a per-session setting, so it has to run on this connection
+                    ' after Open and before any other query.
+                    If GSTR_DBUSER.ToUpper = "DORNEVIA" Then
+                        gcmd.CommandText = "set search_path to dornevia,public,dict,ctilog,rennorio"
+                        gcmd.ExecuteNonQuery()
+                    End If
+
+                Case Else
+
+            End Select
+
+            ' 1 marks a connection attempt with no error, -1 a failure, and 0 is set by closeDB.
+            GINT_STATE = 1
+
+        Catch ex As Exception
+            GINT_STATE = -1
+            ' The message names the user and database that failed.
+            ERMS(ex, "データベースに接続できません。" & _
+                        "[" & GSTR_DBUSER & "@" & GSTR_DBNAME & "]", False)
+        End Try
+    End Sub
+
+    'DataBase Close
+    Public Sub closeDB()
+        Try
+            If Not IsNothing(grdr) Then
+                grdr.Close()
+            End If
+
+            gadp = Nothing
+            gcmd = Nothing
+            gtrn = Nothing
+
+            ' If this throws, for example when gcon is Nothing, GINT_STATE is left unchanged and
+            ' the error is reported.
+            gcon.Close()
+            GC.Collect()
+
+            GINT_STATE = 0
+        Catch ex As Exception
+            ERMS(ex, "", True)
+        End Try
+    End Sub
+
+    'Compare Table's List..
+    Public Sub ColExistAdd(ByVal strTableName As String, _
+                            ByVal strFieldName As String, _
+                            ByVal strFieldType As String _
+                            )
+        Dim strColNames(0) As String
+        Dim strColType(0) As String
+        Try
+            strColNames(0) = strFieldName
+            strColType(0) = strFieldType
+            ' Passes the single column as one-element arrays to the array overload.
+            ColExistAdd(strTableName, strColNames, strColType)
+        Catch ex As Exception
+            closeDB()
+            ERMS(ex, "", True)
+        End Try
+    End Sub
+
+    Private Sub getDpendView(ByVal dt As DataTable, _
+                        ByVal strTable As String _
+            )
+    End Sub
+
+    Private Sub setDpendView(ByVal dt As DataTable _
+            )
+    End Sub
+
+
+End Module
