@@ -525,7 +525,7 @@ Public Class DBAC
                         ' Both the connect and command timeouts are 300 seconds.
                         getConStr += "TimeOut=300;"
                         getConStr += "commandTimeOut=300;"
-                        getConStr += "Encoding=UNICODE;"
+                        getConStr += "Encoding=UTF8;"
                     Else
                         getConStr = "Provider=PostgreSQL OLE DB Provider;"
                         getConStr += "Data Source=" & servSTR & ";"

@@ -18,6 +18,7 @@ Public Class INIT
         sFullPath = System.Reflection.Assembly.GetExecutingAssembly().Location.ToUpper
         sFName = IO.Path.GetFileName(sFullPath).Replace(".EXE", "")
         sPath = sPath & "\" & sFName
+        FilePath = sPath & "\" & sFName & ".ini"
         If Not System.IO.Directory.Exists(sPath) Then
             System.IO.Directory.CreateDirectory(sPath)
         End If
@@ -110,7 +111,7 @@ Public Class INIT
     ''' copied as they are. When the file or the key is missing, the key and value are added at the
     ''' end.
     ''' </summary>
-    Sub setVal(ByVal strValue As String, ByVal strKey As String)
+    Sub setVal(ByVal strKey As String, ByVal strValue As String)
         Dim SR As StreamReader  'テキスト読み込み用
         Dim SR_str As String    '以下同じ
         Dim SW As StreamWriter  'テキスト書き込み用

@@ -235,11 +235,11 @@ Public Class frm0000Cancel
                 Call setColumnStyle(dg1, "zip_code", "郵便番号", GetType(String), 10, "", CType(-1, TextAlignEnum))
                 Call setColumnStyle(dg1, "address", "住所", GetType(String), 10, "", CType(-1, TextAlignEnum))
             End If
-            Call setColumnStyle(dg1, "TIKU_CODE", "", GetType(Integer), 0, "", CType(-1, TextAlignEnum))
+            Call setColumnStyle(dg1, "tiku_code", "", GetType(Integer), 0, "", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "tiku_name", "地区", GetType(String), 10, "", CType(-1, TextAlignEnum))
-            Call setColumnStyle(dg1, "COURSE_CODE", "", GetType(Integer), 0, "", CType(-1, TextAlignEnum))
+            Call setColumnStyle(dg1, "course_code", "", GetType(Integer), 0, "", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "course_name", "コース", GetType(String), 10, "", CType(-1, TextAlignEnum))
-            Call setColumnStyle(dg1, "GYOSYA_CODE", "", GetType(Integer), 0, "", CType(-1, TextAlignEnum))
+            Call setColumnStyle(dg1, "gyosya_code", "", GetType(Integer), 0, "", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "gyosya_name", "業者", GetType(String), 10, "", CType(-1, TextAlignEnum))
             ' The room-night figure covers the whole stay even when amounts are limited to the
             ' use-date range. In that mode it gets width 0, like the code columns.

@@ -1,4 +1,4 @@
-Module mdlCheckTable
+Partial Module mdlCheckTable
 
     Public Sub CheckView(ByVal strViewName As String)
         Dim str As String
@@ -17,7 +17,7 @@ Module mdlCheckTable
             ' An existing view is never recreated, so edits to this definition do not reach it.
             If ViewExist(strViewName) = False Then
                 Select Case strViewName
-                    Case ""
+                    Case "MST_KKK_RENRAKU"
 
                         str = "create view MST_KKK_RENRAKU as"
                         str = str & " select"

@@ -33,7 +33,7 @@ Partial Public Module mdlDBUtil
         Dim intTemp As Integer
         ' Taken before openDB so that closeDB at the end runs only when this routine opened the
         ' connection itself. A connection already open on entry is left as found.
-        Dim intState As Integer = gintState
+        Dim intState As Integer = GINT_STATE
         Dim wTotalRows As Integer
 
         '-------------------------------------
@@ -46,7 +46,7 @@ Partial Public Module mdlDBUtil
                 Call openDB()
             End If
 
-            Select Case gintDBMODE
+            Select Case GINT_DBMODE
                 Case 0   'OLEDB
 
                     ' The restrictions are catalog, schema and table. With all of them Nothing,
@@ -79,13 +79,13 @@ Partial Public Module mdlDBUtil
                     strSQL = strSQL & " from pg_indexes"
                     ' This is an exact, case-sensitive comparison, so any other spelling of the
                     ' user falls to the Else branch.
-                    If gstrDbUser = "BRAVITRO" Then
+                    If GSTR_DBUSER = "BRAVITRO" Then
                         strSQL = strSQL & " where schemaname='public'"
                     Else
                         ' The schema name is the database user in lower case, with single quotes
                         ' doubled so it stays one SQL literal. Indexes in dict, ctilog and public
                         ' are listed as well.
-                        strSQL = strSQL & " where schemaname='" + gstrDbUser.ToLower.Replace("'", "''") + "'"
+                        strSQL = strSQL & " where schemaname='" + GSTR_DBUSER.ToLower.Replace("'", "''") + "'"
                         strSQL = strSQL & " or schemaname='dict' or schemaname='ctilog' or schemaname='public'"
                     End If
 
@@ -178,14 +178,14 @@ Partial Public Module mdlDBUtil
             Call checkIndexSub(dt, "TRN_CHNGE_HISTORY", "KOSIN_KBN", "TRN_CHNGE_HISTORY06")
 
             '電話番号関連の追加分
-            If gintDBMODE = 1 And gstrDbUser.ToUpper = "BRAVITRO " Then
+            If GINT_DBMODE = 1 And GSTR_DBUSER.ToUpper = "BRAVITRO " Then
                 ' Oracle's user_ind_columns gives one row per indexed column, so each column of
                 ' the composite key is checked against its own row.
                 Call checkIndexSub(dt, "MT_TELEPHONE", "TEL_NUM", "T_MT_TELEPHONE_PK")
                 Call checkIndexSub(dt, "MT_TELEPHONE", "BRANCH_NUM", "T_MT_TELEPHONE_PK")
                 Call checkIndexSub(dt, "MT_TELEPHONE", "SEARCH_TEL", "SEARCH_TEL_INDEX")
                 Call checkIndexSub(dt, "MST_YUBIN", "PC", "IDX_MST_YUBIN")
-            ElseIf gintDBMODE = 3 Then
+            ElseIf GINT_DBMODE = 3 Then
                 ' On PostgreSQL column_name holds the whole column list with spaces removed. A
                 ' composite index is matched only when its columns are passed comma-joined, in
                 ' index order, with no spaces.
@@ -317,7 +317,7 @@ Partial Public Module mdlDBUtil
             ' skipped when IsSynonym returns True, and Exit Sub keeps the general path below from
             ' also running.
             If gintUserID = 15 Then
-                If gintDBMODE = 3 Then
+                If GINT_DBMODE = 3 Then
 
 
                     strTableName = strTableName.ToLower()
@@ -345,7 +345,7 @@ Partial Public Module mdlDBUtil
             '-------------------------------------
             '   インデックス定義の存在確認
             '-------------------------------------
-            If gintDBMODE = 3 Then
+            If GINT_DBMODE = 3 Then
 
                 ' PostgreSQL folds unquoted identifiers to lower case, and that is how pg_indexes
                 ' reports them, so names are lowered before the lookup and the create.
@@ -404,7 +404,7 @@ Partial Public Module mdlDBUtil
         Dim strSQL As String
         Dim i As Integer
         Dim dr As DataRow
-        Dim intState As Integer = gintState
+        Dim intState As Integer = GINT_STATE
 
         Dim ds, ds2 As DataSet
         ' Stays False unless a catalog row matches.
@@ -419,7 +419,7 @@ Partial Public Module mdlDBUtil
                 Call openDB()
             End If
 
-            Select Case gintDBMODE
+            Select Case GINT_DBMODE
                 Case 0   'OLEDB
                     ' The fourth restriction is TABLE_TYPE, and "TABLE" leaves out views and
                     ' system tables.
@@ -449,10 +449,10 @@ Partial Public Module mdlDBUtil
                     ' For BRAVITRO, or when gintUserID is 54, only schema public is searched.
                     ' Otherwise the user's own schema plus dict and ctilog are searched, without
                     ' public, unlike the index query in checkIndex.
-                    If gstrDBUSER = "BRAVITRO" Or gintUserID = 54 Then
+                    If GSTR_DBUSER = "BRAVITRO" Or gintUserID = 54 Then
                         strSQL = strSQL + " where schemaname='public'"
                     Else
-                        strSQL = strSQL + " where schemaname='" + gstrDBUSER.ToLower.Replace("'", "''") + "'"
+                        strSQL = strSQL + " where schemaname='" + GSTR_DBUSER.ToLower.Replace("'", "''") + "'"
                         strSQL = strSQL + " or schemaname='dict' or schemaname='ctilog'"
                     End If
                     strSQL = strSQL + " order by SCHEMANAME,TABLENAME"

@@ -114,7 +114,36 @@ Partial Public Module mdlDBUtil
     Public Function dbCheck(booUpSeq As Boolean, _
                              booVacuum As Boolean, _
                              booInit As Boolean) As Boolean
+        ' The connection is opened here only when none is open, and then closed again.
+        Dim intState As Integer = GINT_STATE
 
+        Try
+            If intState = 0 Then Call openDB()
+
+            'シーケンス再作成
+            If booUpSeq Then Call updateSequence()
+
+            'バキューム
+            If booVacuum Then
+                gcmd.CommandText = "vacuum analyze"
+                gcmd.ExecuteNonQuery()
+            End If
+
+            '項目追加・インデックス作成・ビュー作成
+            If booInit Then
+                Call dbCheckMeisai()
+                Call checkIndex()
+                Call CheckView("MST_KKK_RENRAKU")
+            End If
+
+            If intState = 0 Then Call closeDB()
+            Return True
+
+        Catch ex As Exception
+            If intState = 0 Then Call closeDB()
+            Call ERMS(ex, "", True)
+            Return False
+        End Try
     End Function
 
 

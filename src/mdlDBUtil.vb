@@ -50,7 +50,7 @@ Partial Public Module mdlDBUtil
                     strDBConn = strDBConn & "Password=" & GSTR_PASS & ";"
                     strDBConn = strDBConn & "TimeOut=300;"
                     strDBConn = strDBConn & "commandTimeOut=600;"
-                    strDBConn = strDBConn & "Encoding=UNICODE;"
+                    strDBConn = strDBConn & "Encoding=UTF8;"
 
                     ' Only an open connection is closed before being replaced; a closed or missing
                     ' one is simply overwritten.
@@ -129,13 +129,54 @@ Partial Public Module mdlDBUtil
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Records in dt the name and definition of each view that reads strTable, then drops those
+    ''' views so that the table can be altered. Runs on the open connection.
+    ''' </summary>
     Private Sub getDpendView(ByVal dt As DataTable, _
                         ByVal strTable As String _
             )
+        Dim cmd As New NpgsqlCommand
+        Dim dr As DataRow
+
+        cmd.Connection = gcon
+        cmd.CommandText = "select distinct cast(cast(v.oid as regclass) as text) as view_name, pg_get_viewdef(v.oid) as view_def"
+        cmd.CommandText &= " from pg_depend d"
+        cmd.CommandText &= " inner join pg_rewrite r on r.oid = d.objid"
+        cmd.CommandText &= " inner join pg_class v on v.oid = r.ev_class"
+        cmd.CommandText &= " where d.refobjid = to_regclass(@table) and v.oid <> d.refobjid and v.relkind = 'v'"
+        cmd.Parameters.AddWithValue("table", strTable)
+        Call New NpgsqlDataAdapter(cmd).Fill(dt)
+
+        For Each dr In dt.Rows
+            gcmd.CommandText = "drop view " & dr("view_name")
+            gcmd.ExecuteNonQuery()
+        Next
     End Sub
 
+    ''' <summary>
+    ''' Creates again the views that getDpendView recorded in dt. The caller may already have
+    ''' closed its connection, so one is opened here when none is open.
+    ''' </summary>
     Private Sub setDpendView(ByVal dt As DataTable _
             )
+        Dim intState As Integer = GINT_STATE
+        Dim dr As DataRow
+
+        Try
+            If dt.Rows.Count = 0 Then Exit Sub
+            If intState = 0 Then openDB()
+
+            For Each dr In dt.Rows
+                gcmd.CommandText = "create view " & dr("view_name") & " as " & dr("view_def")
+                gcmd.ExecuteNonQuery()
+            Next
+
+            If intState = 0 Then closeDB()
+        Catch ex As Exception
+            If intState = 0 Then closeDB()
+            ERMS(ex, "", True)
+        End Try
     End Sub
 
 

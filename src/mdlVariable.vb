@@ -152,6 +152,19 @@ Module mdlVariable
         yoAHY
         kaijyo
     End Enum
+    ''' <summary>
+    ''' GINT_DBMODE values: 3 is PostgreSQL, 0 the OLE DB mode that builds both wildcard forms.
+    ''' </summary>
+    Public Enum eyDBMode As Integer
+        INTEGRATED_MODE = 0
+        POSTGRESQL = 3
+    End Enum
+    ''' <summary>
+    ''' GINT_STATE before any connection is made.
+    ''' </summary>
+    Public Enum eyInitState As Integer
+        PRG_START = 0
+    End Enum
 
     ''' <summary>
     ''' The field comments give maximum lengths in characters: 20 for names and 8 for each
