@@ -1,0 +1,1 @@
+-- Test data beside the schema: filled by the tests themselves.
