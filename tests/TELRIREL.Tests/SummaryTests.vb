@@ -1,6 +1,10 @@
 Public Class SummaryTests
 
     Public Sub New()
+        FillBookings()
+    End Sub
+
+    Friend Shared Sub FillBookings()
         For Each table As String In {"trn_yoyaku_kihon", "trn_yoyaku_meisai", "mst_syohin", "mst_tiku", "mst_course", "mst_gyosya", "mst_kokyaku", "trn_chnge_history"}
             Exec("delete from " & table)
         Next
@@ -16,7 +20,7 @@ Public Class SummaryTests
         Booking(3, 1, #4/20/2026#, #4/20/2026#, #3/15/2026 9:00:00 AM#, #4/1/2026 9:00:00 AM#)
     End Sub
 
-    Private Sub Booking(no As Integer, akaden As Integer, arrival As Date, departure As Date, registered As Date, cancelled As Date)
+    Private Shared Sub Booking(no As Integer, akaden As Integer, arrival As Date, departure As Date, registered As Date, cancelled As Date)
         Exec("insert into trn_yoyaku_kihon (yoyaku_no, totyaku_dt, syuppatu_dt, kokyaku_code, kokyaku_name2, tiku_code, course_code, gyosya_code, heya_suryo, akaden_flg) values (@p0,@p1,@p2,'K1','山田',1,5,7,2,@p3)", no, arrival, departure, akaden)
         ' Room lines (kbn 1 and 2) on the first two days, an extra (kbn 3) and a kbn 7 line.
         For Each line In {({100, 1, 2, 20000, 0}), ({200, 2, 1, 5000, 1}), ({300, 3, 1, 1500, 0}), ({700, 7, 1, 999, 0})}
@@ -25,7 +29,7 @@ Public Class SummaryTests
         Exec("insert into trn_chnge_history (yoyaku_no, update_dt, henko_naiyo, kosin_kbn) values (@p0,@p1,'新規',1),(@p0,@p2,'キャンセル 電話',2)", no, registered, cancelled)
     End Sub
 
-    Private Shared Function Summary(form As frm0000Cancel, basis As RadioButton, extras As Boolean, Optional from As Date = #3/1/2026#) As DataTable
+    Friend Shared Function Summary(form As frm0000Cancel, basis As RadioButton, extras As Boolean, Optional from As Date = #3/1/2026#) As DataTable
         basis.Checked = True
         form.CheckBox1.Checked = extras
         form.DateTimePicker1.Value = from
