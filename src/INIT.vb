@@ -96,6 +96,7 @@ Public Class INIT
 
             Else
                 'キー値がファイル中から見つからなかったとき、セクションのみ書きこむ
+                SR.Close()
                 setVal(strKey, "")
 
             End If
