@@ -125,7 +125,7 @@ Partial Public Module mdlDBUtil
 
             'バキューム
             If booVacuum Then
-                gcmd.CommandText = "vacuum analyze"
+                gcmd.CommandText = "vacuum"
                 gcmd.ExecuteNonQuery()
             End If
 

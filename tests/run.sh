@@ -4,7 +4,8 @@
 set -e
 cd "$(dirname "$0")/.."
 dotnet build tests/TELRIREL.Tests/TELRIREL.Tests.vbproj -nologo -v q -clp:ErrorsOnly
-RUNNER=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net4*/ | tail -1)
+PACKAGES=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+RUNNER=$(ls -d "$PACKAGES"/xunit.runner.console/2.9.3/tools/net4*/ | tail -1)
 set +e
 MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono --debug "$RUNNER/xunit.console.exe" \
   tests/TELRIREL.Tests/bin/Debug/net48/TELRIREL.Tests.dll -parallel none -noshadow "$@" | tee /tmp/telrirel-tests.log
