@@ -2,19 +2,33 @@
 -- Loaded by setup/startdb.sh as the settings file's DBUSER, into the schema of that name.
 
 -- 起動: 日次日付
-create table mst_system (nitiji_dt date);
+create table mst_system (nitiji_dt date, nyuto_ryo_s_adult integer);
 insert into mst_system (nitiji_dt) values (current_date);
 
 -- キャンセル集計
 create table trn_yoyaku_kihon (
     yoyaku_no integer, totyaku_dt date, syuppatu_dt date, kokyaku_code varchar(20),
     kokyaku_name2 varchar(100), tiku_code integer, course_code integer, gyosya_code integer,
-    heya_suryo integer, akaden_flg integer, kanji_code varchar(20), yoyaku_kbn integer);
+    heya_suryo integer, akaden_flg integer, kanji_code varchar(20), yoyaku_kbn integer,
+    heya_no integer, syohizei_ritu numeric, riyo_kbn integer);
 create table trn_yoyaku_meisai (
     meisai_id integer, yoyaku_no integer, riyo_dt date, syohin_code integer, syohin_kbn integer,
     suryo integer, kingaku integer, rakingaku integer, syohizei integer, nyutozei integer,
-    serviceryo integer, riyo_kbn integer, sex_ad_ch_kbn integer);
-create table mst_syohin (syohin_code integer, syohin_kbn integer);
+    serviceryo integer, riyo_kbn integer, sex_ad_ch_kbn integer,
+    bunkatu_no integer, syohin_name varchar(100), coupon_no varchar(255), set_kbn integer,
+    kazei_kbn integer, adult_kbn integer, serviceryo_kbn integer, nyutozei_kbn integer,
+    syohizei_kbn integer, komi_code integer, serviceryo_komi_kbn integer,
+    nyutozei_komi_kbn integer, syohizei_komi_kbn integer, tokusyozei_komi_kbn integer,
+    tanka integer, nyutoryo integer, tokusyozei integer, tokusyozei_hyojun integer,
+    kingaku_sykuhaku integer, serviceryo_syuku integer, nyutoryo_syuku integer,
+    nyutozei_syuku integer, syohizei_syuku integer, tokusyozei_syuku integer,
+    tokusyozei_hyojun_syuku integer, nitiji_flg integer, siire_tanka integer, heya_no integer,
+    ninzu_hm integer, ninzu_m integer, ninzu_w integer, ryori_rank integer, gu_code integer,
+    gu_kingaku integer, syohizei_ritu integer, uketuke_dt timestamp, tesuryo_percent integer);
+create table mst_syohin (
+    syohin_code integer, syohin_kbn integer, syohin_name varchar(100), nyutozei_kbn integer,
+    kazei_kbn integer, seijin_kbn integer, hosiryo_kbn integer, syohizei_kbn integer,
+    komi_code integer);
 create table mst_tiku (tiku_code integer, tiku_name varchar(100));
 create table mst_course (course_code integer, course_name varchar(100));
 create table mst_gyosya (gyosya_code integer, gyosya_name varchar(100));
@@ -31,9 +45,24 @@ create table trn_ryosyu_kihon (
     akaden_flg integer, kokyaku_code varchar(20));
 create table trn_ryosyu_meisai (
     meisai_id integer, kanri_no integer, riyo_dt date, keijo_dt date, riyo_kbn integer,
-    syohin_kbn integer, bunkatu_no integer);
+    syohin_kbn integer, bunkatu_no integer,
+    syohin_code integer, syohin_name varchar(100), coupon_no varchar(255), set_kbn integer,
+    kazei_kbn integer, adult_kbn integer, serviceryo_kbn integer, nyutozei_kbn integer,
+    syohizei_kbn integer, komi_code integer, serviceryo_komi_kbn integer,
+    nyutozei_komi_kbn integer, syohizei_komi_kbn integer, tokusyozei_komi_kbn integer,
+    suryo integer, tanka integer, kingaku integer, rakingaku integer, serviceryo integer,
+    nyutoryo integer, nyutozei integer, syohizei integer, tokusyozei integer,
+    tokusyozei_hyojun integer, kingaku_sykuhaku integer, serviceryo_syuku integer,
+    nyutoryo_syuku integer, nyutozei_syuku integer, syohizei_syuku integer,
+    tokusyozei_syuku integer, tokusyozei_hyojun_syuku integer, nitiji_flg integer,
+    siire_tanka integer, heya_no integer, konrei_percentage1 integer, konrei_ninzu1 integer,
+    konrei_suryo1 integer, konrei_kingaku1 integer, konrei_biko1 varchar(255),
+    konrei_percentage2 integer, konrei_ninzu2 integer, konrei_suryo2 integer,
+    konrei_kingaku2 integer, konrei_biko2 varchar(255), tesuryo_percent integer,
+    syohizei_ritu integer, uketuke_dt timestamp, akakuro_flg integer);
 create table trn_ryosyu_meisai_rev (kanri_no integer);
-create table trn_ryosyu_taizai (kanri_no integer);
+-- 滞在分: VIW_RYOSYU_MEISAI が select * で明細と繋ぐので同じ列を同じ順に持つ
+create table trn_ryosyu_taizai (like trn_ryosyu_meisai);
 create table wrk_prt_ryosyu_meisai (kanri_no integer);
 create table trn_ryosyu_kihon_rev (kanri_no integer);
 create table wrk_prt_ryosyu_kihon (kanri_no integer);
@@ -95,3 +124,35 @@ create table trn_kihon_sub33 (kihon_sub33_id integer);
 create table trn_kihon_sub19 (kihon_sub19_id integer);
 create table trn_tway_heya (id integer);
 create table trn_kihon_color (kihon_color_id integer);
+
+-- 帳票View (replaceView) の元になる表
+create table mst_komi (
+    komi_code integer, service_komi_kbn integer, nyutozei_komi_kbn integer,
+    syohizei_komi_kbn integer);
+create table trn_tehai_49 (
+    tehai_49_id integer, yoyaku_no integer, riyo_dt date, syohin_code integer, suryo integer,
+    tanka integer, kingaku integer, rakingaku integer, serviceryo integer, nyutoryo integer,
+    nyutozei integer, syohizei integer, tokusyozei integer);
+create table mst_jugyoin (
+    jugyoin_code integer, jugyoin_name varchar(100), ryakusyo varchar(20), busyo_code integer,
+    nodisp_flg integer, sort_index integer, password varchar(20));
+-- VIW_RANK_PLANGROUP が select * で繋ぐので二つは同じ列を同じ順に持つ
+create table mst_tl_net_plangroup (
+    plangroupcode varchar(20), pricerangecount1 varchar(10), pricerangecount2 varchar(10),
+    pricerangecount3 varchar(10), pricerangecount4 varchar(10), pricerangecount5 varchar(10),
+    pricerangecount6 varchar(10), pricerangecount7 varchar(10), pricerangecount8 varchar(10),
+    pricerangecount9 varchar(10), pricerangecount10 varchar(10));
+create table mst_rank_plangroup (like mst_tl_net_plangroup);
+create table mst_tl_rank (
+    plangroupcode varchar(20), kbn integer,
+    kingakua integer, kingakub integer, kingakuc integer, kingakud integer, kingakue integer,
+    kingakuf integer, kingakug integer, kingakuh integer, kingakui integer, kingakuj integer,
+    kingakuk integer, kingakul integer, kingakum integer, kingakun integer, kingakuo integer,
+    kingakup integer, kingakuq integer, kingakur integer, kingakus integer, kingakut integer,
+    kingakuu integer, kingakuv integer, kingakuw integer, kingakux integer, kingakuy integer,
+    kingakuz integer, kingakuaa integer, kingakuab integer, kingakuac integer, kingakuad integer,
+    kingakuae integer, kingakuaf integer, kingakuag integer, kingakuah integer, kingakuai integer,
+    kingakuaj integer, kingakuak integer, kingakual integer, kingakuam integer, kingakuan integer,
+    kingakuao integer, kingakuap integer, kingakuaq integer, kingakuar integer, kingakuas integer,
+    kingakuat integer, kingakuau integer, kingakuav integer, kingakuaw integer, kingakuax integer,
+    kingakuay integer, kingakuaz integer);

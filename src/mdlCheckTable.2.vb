@@ -1502,8 +1502,12 @@ Partial Module mdlCheckTable
 
                 Case "MST_SYAIN"
 
-                    'Viewがある場合戻す
-                    dbDEF.ExecuteNonQuery("drop view " & siName)
+                    Try
+                        'Viewがある場合戻す
+                        dbDEF.ExecuteNonQuery("drop view " & siName)
+                    Catch ex As Exception
+
+                    End Try
 
                     strSQL_prime = ""
                     strSQL_prime += " CREATE OR REPLACE VIEW mst_syain AS  "

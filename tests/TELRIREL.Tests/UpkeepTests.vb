@@ -51,6 +51,58 @@ Public Class UpkeepTests
         End Using
     End Sub
 
+    Private Shared Function Rows(sql As String) As String()
+        Dim dt As New DataTable
+        Using adapter As New Npgsql.NpgsqlDataAdapter(sql, ConnectionString)
+            adapter.Fill(dt)
+        End Using
+        Return dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ReplaceViewBuildsEachReportViewAfterDbCheck()
+        Dim names() As String = {"VIW_RANK_PLANGROUP", "VIW_KOSE", "VIW_NINZU00", "NRBETU_RYOSYU_MEISAI", "VIW_RYOSYU_MEISAI",
+            "PACK_YOYAKU_MEISAI", "PACK_RYOSYU_MEISAI", "TUKI_RYOSYU_MEISAI", "TUKI_YOYAKU_MEISAI", "MST_EIGYO",
+            "MST_KAKARI", "MST_KAKARI_ENKAI", "MST_SYAIN", "MST_YOYAKU_TANTO", "VIW_TL_RANK"}
+        Using dialogs As New Dialogs()
+            Try
+                Assert.True(dbCheck(True, True, True))
+                For Each table As String In {"trn_ryosyu_meisai", "mst_syohin", "mst_tl_net_plangroup", "mst_rank_plangroup", "mst_tl_rank", "mst_jugyoin"}
+                    Exec("delete from " & table)
+                Next
+                Exec("update mst_system set nyuto_ryo_s_adult = 90")
+                Exec("insert into mst_syohin (syohin_code, syohin_kbn, nyutozei_kbn) values (1,1,1),(2,2,1)")
+                Exec("insert into trn_ryosyu_meisai (meisai_id, kanri_no, syohin_code, suryo, kingaku, rakingaku) values (1,1,1,2,30000,30000),(2,1,2,1,5000,5000)")
+                Exec("insert into mst_tl_net_plangroup (plangroupcode, pricerangecount1, pricerangecount2, pricerangecount3) values ('P1','2','4','')")
+                Exec("insert into mst_rank_plangroup (plangroupcode, pricerangecount1) values ('P2','3')")
+                Exec("insert into mst_tl_rank (plangroupcode, kbn, kingakua) values ('P1',1,10000)")
+                Exec("insert into mst_jugyoin (jugyoin_code, jugyoin_name) values (7,'山田')")
+
+                For Each name As String In names
+                    replaceView(name)
+                    Assert.True(ViewExist(name), name)
+                Next
+                replaceView("VIW_NONE")
+                Assert.False(ViewExist("VIW_NONE"))
+                Assert.Empty(dialogs.Messages)
+
+                Assert.Equal({"1 P1", "2 P2"}, Rows("select kbn, plangroupcode from viw_rank_plangroup order by kbn"))
+                Assert.Equal({"P1 2 1 1 10000", "P1 4 2 1 ", "P2 3 1 2 "}, Rows("select plangroupcode, ninzu, range, kbn, kingakua from viw_tl_rank order by plangroupcode, range"))
+                Assert.Equal({"1 1 30000 29900", "1 90 100 100", "2 2 5000 5000"}, Rows("select meisai_id, syohin_code, kingaku, rakingaku from nrbetu_ryosyu_meisai order by meisai_id, syohin_code"))
+                Assert.Equal({"7 山田"}, Rows("select eigyo_code, eigyo_name from mst_eigyo"))
+
+                ' dbCheck adds a column to a table that the views read, and keeps the views.
+                Exec("alter table trn_yoyaku_kihon drop column kokyaku_name_kana")
+                Assert.True(dbCheck(True, True, True))
+                Assert.Empty(dialogs.Messages)
+                Assert.All(names, Sub(name) Assert.True(ViewExist(name), name))
+                Assert.Equal(3, Rows("select * from nrbetu_ryosyu_meisai").Length)
+            Finally
+                Exec("drop view if exists viw_tl_rank, viw_rank_plangroup, viw_kose, viw_ninzu00, nrbetu_ryosyu_meisai, viw_ryosyu_meisai, pack_yoyaku_meisai, pack_ryosyu_meisai, tuki_ryosyu_meisai, tuki_yoyaku_meisai, mst_eigyo, mst_kakari, mst_kakari_enkai, mst_syain, mst_yoyaku_tanto")
+            End Try
+        End Using
+    End Sub
+
     Private Shared Function Codes(where As String) As String()
         Dim dt As New DataTable
         Using adapter As New Npgsql.NpgsqlDataAdapter("select kokyaku_code from mst_kokyaku KKK where " & where & " order by 1", ConnectionString)
