@@ -36,12 +36,8 @@ Public Class UpkeepTests
             Assert.Equal(1L, Exec("select count(*) from information_schema.columns where table_name = 'wrk_prt_ryosyu_meisai' and column_name = 'ryosyu_index'"))
             Assert.Equal(1L, Exec("select count(*) from v_kihon"))
             Assert.Equal(1L, Exec("select count(*) from pg_indexes where indexname = 'idx_trn_yoyaku_kihon1'"))
-            Dim contacts As New DataTable
-            Using adapter As New Npgsql.NpgsqlDataAdapter("select kokyaku_code, renrakusaki, biko from mst_kkk_renraku order by kokyaku_code, sort_index", ConnectionString)
-                adapter.Fill(contacts)
-            End Using
             Assert.Equal({"K1 0312345678 TEL", "K1 09011112222 MOB", "K2 08033334444 MOB"},
-                         contacts.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
+                         Rows("select kokyaku_code, renrakusaki, biko from mst_kkk_renraku order by kokyaku_code, sort_index"))
 
             ' A second run finds everything in place.
             Dim before As Long = Indexes()
@@ -104,11 +100,7 @@ Public Class UpkeepTests
     End Sub
 
     Private Shared Function Codes(where As String) As String()
-        Dim dt As New DataTable
-        Using adapter As New Npgsql.NpgsqlDataAdapter("select kokyaku_code from mst_kokyaku KKK where " & where & " order by 1", ConnectionString)
-            adapter.Fill(dt)
-        End Using
-        Return dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray()
+        Return Rows("select kokyaku_code from mst_kokyaku KKK where " & where & " order by 1")
     End Function
 
     <Fact>
