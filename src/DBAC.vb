@@ -121,10 +121,9 @@ Public Class DBAC
 
             Dim strMsg As String = ""
             Dim strFile As System.IO.StreamWriter
-            ' The log is appended with GSJIS_ENC. hh is a 12-hour clock, so 14:05 is written as
-            ' 02:05.
+            ' The log is appended with GSJIS_ENC, with the time on a 24-hour clock.
             strFile = New System.IO.StreamWriter(GSTR_FILE_ERRLOG, True, GSJIS_ENC)
-            strMsg = Format(Now(), "yyyy/MM/dd hh:mm:ss") & vbCrLf
+            strMsg = Format(Now(), "yyyy/MM/dd HH:mm:ss") & vbCrLf
             strMsg = strMsg & ex.Message & ex.StackTrace & vbCrLf & vbCrLf
             strFile.Write(strMsg)
             strFile.Close()
@@ -168,7 +167,7 @@ Public Class DBAC
 
             Dim strFile As System.IO.StreamWriter
             strFile = New System.IO.StreamWriter(GSTR_FILE_ERRLOG, True, GSJIS_ENC)
-            strMsg = Format(Now(), "yyyy/MM/dd hh:mm:ss") & vbCrLf
+            strMsg = Format(Now(), "yyyy/MM/dd HH:mm:ss") & vbCrLf
             strMsg = strMsg & ex.Message & ex.StackTrace & vbCrLf & siName & vbCrLf
             strFile.Write(strMsg)
             strFile.Close()
@@ -188,7 +187,7 @@ Public Class DBAC
                 rdr.Close()
             End If
 
-            If Not IsNothing(con) And Me.IsClose = False Then
+            If Not IsNothing(con) AndAlso Me.IsClose = False Then
                 con.Close()
             End If
 
@@ -204,7 +203,7 @@ Public Class DBAC
         Catch ex As Exception
             Throw
         Finally
-            con.dispose()
+            If Not IsNothing(con) Then con.dispose()
         End Try
 
     End Sub
@@ -1053,7 +1052,7 @@ Public Class DBAC
         Catch ex As Exception
             Throw
         Finally
-            rdr.Close()
+            If Not IsNothing(rdr) Then rdr.Close()
             rdr = Nothing
         End Try
 

@@ -19,6 +19,7 @@ Public Class INIT
         sFName = IO.Path.GetFileName(sFullPath).Replace(".EXE", "")
         sPath = sPath & "\" & sFName
         FilePath = sPath & "\" & sFName & ".ini"
+        ds = New DataSet("BRAVITRO21")
         If Not System.IO.Directory.Exists(sPath) Then
             System.IO.Directory.CreateDirectory(sPath)
         End If
@@ -103,6 +104,7 @@ Public Class INIT
             SR.Close()
 
         Catch ex As Exception
+            If Not IsNothing(SR) Then SR.Close()
             Throw
         End Try
     End Function
@@ -216,6 +218,7 @@ Public Class INIT
             ds.WriteXml(FilePath.Replace(".ini", ".xml"))
             ds.WriteXmlSchema(FilePath.Replace(".ini", "S.xml"))
         Catch ex As Exception
+            If Not IsNothing(SR) Then SR.Close()
             ERMS(ex, "", True)
             Throw
         End Try

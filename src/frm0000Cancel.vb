@@ -245,7 +245,7 @@ Public Class frm0000Cancel
             ' use-date range. In that mode it gets width 0, like the code columns.
             Call setColumnStyle(dg1, "heyasu", "部屋数", GetType(Integer), CInt(IIf(RadioButton2.Checked, 0, 10)), "#,###", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "ninzu", "人数", GetType(Integer), 10, "#,###", CType(-1, TextAlignEnum))
-            Call setColumnStyle(dg1, "kingaku", "金額", GetType(Integer), 0, "#,###", CType(-1, TextAlignEnum))
+            Call setColumnStyle(dg1, "kingaku", "金額", GetType(Integer), 10, "#,###", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "rakingaku", "裸金額", GetType(Integer), 10, "#,###", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "syohizei", "消費税", GetType(Integer), 10, "#,###", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "nyutozei", "入湯税", GetType(Integer), 10, "#,###", CType(-1, TextAlignEnum))
@@ -254,7 +254,7 @@ Public Class frm0000Cancel
             dg1.AutoSizeCols()
 
         Catch ex As Exception
-
+            Call ERMS(ex, "", True)
         Finally
             '============================================================================
             ' ＤＢクローズ

@@ -58,6 +58,7 @@ Partial Module mdlCheckTable
 
         Catch exp As Exception
             ex = exp
+            If oldState = 0 Then closeDB()
             ERMS(ex, "", True)
 
         End Try

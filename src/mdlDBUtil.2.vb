@@ -34,12 +34,14 @@ Partial Public Module mdlDBUtil
             If Not TableExist(strTableName) Then
                 deleteREPVIEW(strTableName)
                 createREPVIEW(strTableName)
+                If intStateBk = 0 Then closeDB()
                 Return
             End If
 
             '２月分ビューならOUT
             If ViewExist(strTableName) Then
                 ' A view gets no ALTER, so the method stops here.
+                If intStateBk = 0 Then closeDB()
                 Return
             End If
 
@@ -387,7 +389,7 @@ Partial Public Module mdlDBUtil
                         gcmd.CommandText = strSQL
                         gcmd.ExecuteNonQuery()
                     ElseIf strTableName = "TRN_YOYAKU_MEISAI" And strFieldName(insCnt) = "TESURYO_PERCENT" Then
-                        strSQL = "update TRN_RYOSYU_MEISAI set"
+                        strSQL = "update TRN_YOYAKU_MEISAI set"
                         strSQL = strSQL & " TESURYO_PERCENT = null"
                         gcmd.CommandText = strSQL
                         gcmd.ExecuteNonQuery()

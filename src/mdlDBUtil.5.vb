@@ -178,7 +178,7 @@ Partial Public Module mdlDBUtil
             Call checkIndexSub(dt, "TRN_CHNGE_HISTORY", "KOSIN_KBN", "TRN_CHNGE_HISTORY06")
 
             '電話番号関連の追加分
-            If GINT_DBMODE = 1 And GSTR_DBUSER.ToUpper = "BRAVITRO " Then
+            If GINT_DBMODE = 1 And GSTR_DBUSER.ToUpper = "BRAVITRO" Then
                 ' Oracle's user_ind_columns gives one row per indexed column, so each column of
                 ' the composite key is checked against its own row.
                 Call checkIndexSub(dt, "MT_TELEPHONE", "TEL_NUM", "T_MT_TELEPHONE_PK")
@@ -281,6 +281,9 @@ Partial Public Module mdlDBUtil
             '  例外処理 終了
             '-------------------------------------
         Catch ex As Exception
+            If intState = 0 Then
+                Call closeDB()
+            End If
             Call ERMS(ex, "", True)
         End Try
 
@@ -468,9 +471,8 @@ Partial Public Module mdlDBUtil
             '-------------------------------------
             For i = 0 To dt.Rows.Count - 1
                 dr = dt.Rows(i)
-                ' Catalog names are upper-cased but the argument is compared as given, so only an
-                ' upper-case strTableName can match.
-                If CStr(dr("TABLE_NAME")).ToUpper = strTableName Then
+                ' Both names are upper-cased, so the argument matches in any case.
+                If CStr(dr("TABLE_NAME")).ToUpper = strTableName.ToUpper Then
                     TableExist = True
                     Exit For
                 End If

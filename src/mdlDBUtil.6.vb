@@ -33,7 +33,7 @@ Partial Public Module mdlDBUtil
                     Dim ds As New DataSet()
                     'SQL文
                     'SQL statement
-                    strSQL = "select VIEW_NAME from USER_TABLES"
+                    strSQL = "select VIEW_NAME from USER_VIEWS"
                     'SQL文を設定する
                     'Set SQL statement
                     gadp.SelectCommand.CommandText = strSQL
@@ -398,8 +398,8 @@ Partial Public Module mdlDBUtil
                         If (IntCnt > 0) Then
                             strKEY = strKEY & " and "
                         End If
-                        strKEY = strKEY & strTblname & "." & dt.Columns(IntCnt).ColumnName
-                        strKEY = strKEY & " = old." & dt.Columns(IntCnt).ColumnName
+                        strKEY = strKEY & strTblname & "." & dt.PrimaryKey(IntCnt).ColumnName
+                        strKEY = strKEY & " = old." & dt.PrimaryKey(IntCnt).ColumnName
                     Next
                 End If
                 'update
@@ -409,7 +409,7 @@ Partial Public Module mdlDBUtil
 
                 strSets = ""
                 For IntCnt = 0 To dt.Columns.Count - 1
-                    If InStr(dt.Columns(IntCnt).ColumnName, strKEY) = 0 Then
+                    If InStr(strKEY, dt.Columns(IntCnt).ColumnName) = 0 Then
                         If strSets <> "" Then
                             strSets = strSets & ","
                         End If
@@ -436,6 +436,7 @@ Partial Public Module mdlDBUtil
             End If
             If intDBOpen = 0 Then closeDB()
         Catch ex As Exception
+            If intDBOpen = 0 Then closeDB()
             ERMS(ex, "", True)
         End Try
     End Sub
@@ -454,6 +455,7 @@ Partial Public Module mdlDBUtil
         Dim strSQL As String
         Dim strSchema As String = Nothing
         Dim strView As String = Nothing
+        Dim strDef As String
 
         Try
             If intDBOpen = 0 Then openDB()
@@ -478,24 +480,30 @@ Partial Public Module mdlDBUtil
                 grdr.Close()
             End If
             If ret Then
+                ' The view's definition is kept, so that it is made again as it was.
+                Dim cmdDef As New Npgsql.NpgsqlCommand("select pg_get_viewdef(cast(@view as regclass))", gcon)
+                cmdDef.Parameters.AddWithValue("view", strSchema & "." & strView)
+                strDef = cmdDef.ExecuteScalar()
                 ' The dependent view is dropped first so the statement can change the table, which
                 ' PostgreSQL refuses while a view depends on it.
                 strSQL = "drop view " & strSchema & "." & strView
                 gcmd.CommandText = strSQL
                 gcmd.ExecuteNonQuery()
-                gcmd.CommandText = strEXEC_SQL
-                gcmd.ExecuteNonQuery()
-                ' select * is expanded when the view is created, so recreating it after the
-                ' statement picks up the table's current columns.
-                strSQL = "create view " & strSchema & "." & strView & " as "
-                strSQL = strSQL & "select * from " & GSTR_DBUSER.ToLower & "." & strTblName
-                gcmd.CommandText = strSQL
-                gcmd.ExecuteNonQuery()
+                Try
+                    gcmd.CommandText = strEXEC_SQL
+                    gcmd.ExecuteNonQuery()
+                Finally
+                    ' The view is made again also when the statement fails.
+                    strSQL = "create view " & strSchema & "." & strView & " as "
+                    strSQL = strSQL & strDef
+                    gcmd.CommandText = strSQL
+                    gcmd.ExecuteNonQuery()
+                End Try
             End If
             If intDBOpen = 0 Then closeDB()
             Return ret
         Catch ex As Exception
-            closeDB()
+            If intDBOpen = 0 Then closeDB()
             ERMS(ex, "", True)
             Return False
         End Try

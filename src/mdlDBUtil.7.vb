@@ -38,9 +38,9 @@ Partial Public Module mdlDBUtil
                 ' The alias is the text before the first dot of the first field ("KKK.TEL1" gives
                 ' "KKK"), or "KKK" when no fields are given. The contact subquery is skipped for
                 ' alias "TLK".
-                If IIf(strFields.Length = 0, "KKK", strFields(0).Split(".")(0)) <> "TLK" Then
+                If If(strFields.Length = 0, "KKK", strFields(0).Split(".")(0)) <> "TLK" Then
                     strRet += " or exists (select 1 from mst_kokyaku_syozoku syo where "
-                    strRet += IIf(strFields.Length = 0, "KKK", strFields(0).Split(".")(0))
+                    strRet += If(strFields.Length = 0, "KKK", strFields(0).Split(".")(0))
                     strRet += ".KOKYAKU_CODE = syo.KOKYAKU_CODE1 "
                     ' The stored contact value, with hyphens removed, must equal the digits
                     ' exactly.

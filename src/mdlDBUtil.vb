@@ -18,6 +18,8 @@ Partial Public Module mdlDBUtil
 
             Select Case GINT_DBMODE
                 Case 0                  'Access 2000-2003
+                    ' As for PostgreSQL, an open connection is closed before being replaced.
+                    If Not IsNothing(gcon) AndAlso InStr(gcon.State.ToString.ToUpper, "OPEN") <> 0 Then closeDB()
                     gcon = New OleDbConnection
                     strDBConn = "Provider=Microsoft.Jet.OLEDB.4.0;"
                     strDBConn = strDBConn & "Data Source=" & GSTR_DBNAME & ";"

@@ -157,7 +157,8 @@ Module mdlUtl
             End If
 
         Catch ex As Exception
-            ' Closes the connection this call opened, then returns "".
+            ' Closes the reader and the connection this call opened, then returns "".
+            If Not IsNothing(grdr) Then grdr.Close()
             If intInitState = eyInitState.PRG_START Then
                 closeDB()
             End If
@@ -190,7 +191,7 @@ Module mdlUtl
 
             Dim streamWriter As StreamWriter = New StreamWriter(GSTR_FILE_ERRLOG, True, GSJIS_ENC)
             Dim strText As String
-            strText = Format(Now, "yyyy/MM/dd hh:mm:ss") & vbCrLf
+            strText = Format(Now, "yyyy/MM/dd HH:mm:ss") & vbCrLf
             strText &= exEX.Message
             strText &= exEX.StackTrace
             ' A blank line ends each entry so appended entries stay separated.
@@ -370,7 +371,7 @@ Module mdlUtl
 
         Try
             ' The name is Title followed by a 14-digit timestamp and ".xlsx".
-            sfd.FileName = Title & Now.ToString("yyyyMMddhhmmss") & ".xlsx"
+            sfd.FileName = Title & Now.ToString("yyyyMMddHHmmss") & ".xlsx"
 
             'デスクトップを取得
             sfd.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
@@ -418,7 +419,7 @@ Module mdlUtl
     Public Sub saveC1GridCSV(ByVal dg As C1.Win.C1FlexGrid.C1FlexGrid, ByVal Title As String)
         Dim sfd As SaveFileDialog = New SaveFileDialog
         Try
-            sfd.FileName = Title & Now.ToString("yyyyMMddhhmmss") & ".csv"
+            sfd.FileName = Title & Now.ToString("yyyyMMddHHmmss") & ".csv"
 
             'デスクトップを取得
             sfd.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)

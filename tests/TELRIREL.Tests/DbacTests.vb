@@ -22,6 +22,7 @@ Public Class DbacTests
         rdr.Close()
         Assert.True(dba.ExecuteExists("delete from mst_tiku where tiku_code = 1"))
         Assert.False(dba.ExecuteExists("delete from mst_tiku where tiku_code = 1"))
+        Assert.IsType(Of Npgsql.PostgresException)(Record.Exception(Function() dba.ExecuteExists("delete from mst_none")))
         Assert.True(dba.IsTableExist("MST_TIKU"))
         Assert.False(dba.IsTableExist("MST_NONE"))
         Assert.Contains("mst_tiku", dba.TableList.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("TABLE_NAME"))))

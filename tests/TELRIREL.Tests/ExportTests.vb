@@ -31,8 +31,8 @@ Public Class ExportTests
         Assert.Equal({"保存しました。"}, Export(Function(f) f.Button3, file))
         Dim lines As String() = IO.File.ReadAllLines(file, Encoding.GetEncoding(932))
         Assert.Equal(2, lines.Length)
-        Assert.StartsWith("到着,出発,登録日,キャンセル,備考,顧客コード,顧客名,地区,コース,業者,部屋数,人数,裸金額,消費税,入湯税,サービス料", lines(0))
-        Assert.Contains(",キャンセル 電話,K1,山田,東京,松コース,旅行社A,4,3,""25,000"",,,", lines(1))
+        Assert.StartsWith("到着,出発,登録日,キャンセル,備考,顧客コード,顧客名,地区,コース,業者,部屋数,人数,金額,裸金額,消費税,入湯税,サービス料", lines(0))
+        Assert.Contains(",キャンセル 電話,K1,山田,東京,松コース,旅行社A,4,3,""25,000"",""25,000"",,,", lines(1))
     End Sub
 
     <Fact>
@@ -42,8 +42,8 @@ Public Class ExportTests
         Using book As New XLWorkbook(file)
             Dim sheet = book.Worksheet("data")
             Assert.Equal("到着", sheet.Cell(1, 1).GetString())
-            Assert.Equal("サービス料", sheet.Cell(1, 16).GetString())
-            Assert.Equal("", sheet.Cell(1, 17).GetString())
+            Assert.Equal("サービス料", sheet.Cell(1, 17).GetString())
+            Assert.Equal("", sheet.Cell(1, 18).GetString())
             Assert.Equal("山田", sheet.Cell(2, 7).GetString())
             Assert.Equal("25,000", sheet.Cell(2, 13).GetString())
         End Using

@@ -39,6 +39,10 @@ Public Class SettingsTests
         Assert.Equal({"[DBMODE]", "postgres", "[DBSERVER]", "localhost", "[SID]", "BRAVITRO", "[DBUSER]", "BRAVITRO", "[DBPASS]", "<DB_PASSWORD>"},
                      IO.File.ReadAllLines(file, sjis))
         Assert.Equal("postgres", ini.getVal("[DBMODE]"))
+        Using dialogs As New Dialogs()
+            ini.txtToXML()
+        End Using
+        Assert.True(IO.File.Exists(file.Replace(".ini", ".xml")))
     End Sub
 
     <Fact>

@@ -53,7 +53,7 @@ Public Class SummaryTests
             Dim dg = form.dg1
             Assert.Equal("到着", dg.Cols("totyaku_dt").Caption)
             Assert.Equal("地区", dg.Cols("tiku_name").Caption)
-            For Each hidden In {"yoyaku_no", "tiku_code", "course_code", "gyosya_code", "kingaku"}
+            For Each hidden In {"yoyaku_no", "tiku_code", "course_code", "gyosya_code"}
                 Assert.False(dg.Cols(hidden).Visible, hidden)
             Next
             Assert.True(dg.Cols("heyasu").Visible)
@@ -85,6 +85,20 @@ Public Class SummaryTests
             Assert.Equal(1 * 2, CInt(dt.Rows(0)("heyasu")))
             Assert.Empty(dialogs.Messages)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub FailedSummaryIsShown()
+        Exec("alter table mst_gyosya rename to mst_gyosya_away")
+        Try
+            Using dialogs As New Dialogs(), form As New frm0000Cancel()
+                form.Show()
+                Summary(form, form.RadioButton1, False)
+                Assert.Contains("mst_gyosya", Assert.Single(dialogs.Messages))
+            End Using
+        Finally
+            Exec("alter table mst_gyosya_away rename to mst_gyosya")
+        End Try
     End Sub
 
     <Fact>

@@ -43,6 +43,13 @@ Public Class UpkeepTests
             Dim before As Long = Indexes()
             Assert.True(dbCheck(False, False, True))
             Assert.Equal(before, Indexes())
+
+            ' A commission column added to the booking details leaves the receipt details alone.
+            Exec("delete from trn_ryosyu_meisai")
+            Exec("insert into trn_ryosyu_meisai (meisai_id, tesuryo_percent) values (1, 5)")
+            Exec("alter table trn_yoyaku_meisai drop column tesuryo_percent")
+            ColExistAdd("TRN_YOYAKU_MEISAI", "TESURYO_PERCENT", "Int")
+            Assert.Equal(5, Exec("select tesuryo_percent from trn_ryosyu_meisai"))
             Assert.Empty(dialogs.Messages)
         End Using
     End Sub
@@ -121,6 +128,9 @@ Public Class UpkeepTests
             gblKOKYAKU_RENRAKU = True
             Assert.Contains("or exists (select 1 from mst_kokyaku_syozoku syo where KKK.KOKYAKU_CODE = syo.KOKYAKU_CODE1", whereLikeTel("03", {"KKK.TEL_NO"}))
             Assert.DoesNotContain("exists", whereLikeTel("03", {"TLK.TEL_NO"}))
+            Using dialogs As New Dialogs()
+                Assert.Contains("where KKK.KOKYAKU_CODE = syo.KOKYAKU_CODE1", whereLikeTel("03", {}))
+            End Using
         Finally
             gintUserID = 0
             gblKOKYAKU_RENRAKU = False
@@ -156,9 +166,9 @@ Public Class UpkeepTests
     <Fact>
     Public Sub TableViewAndSynonymLookups()
         Exec("drop view if exists v_taizai")
-        Exec("create view v_taizai as select * from trn_ryosyu_taizai")
+        Exec("create view v_taizai as select kanri_no from trn_ryosyu_taizai where kanri_no > 1")
         Assert.True(TableExist("TRN_YOYAKU_KIHON"))
-        Assert.False(TableExist("trn_yoyaku_kihon"))
+        Assert.True(TableExist("trn_yoyaku_kihon"))
         Assert.False(TableExist("V_TAIZAI"))
         Assert.True(ViewExist("V_TAIZAI"))
         Assert.False(ViewExist("TRN_YOYAKU_KIHON"))
@@ -174,6 +184,15 @@ Public Class UpkeepTests
             ' made again from the table.
             Assert.True(IsSynonym("TRN_RYOSYU_TAIZAI", "alter table trn_ryosyu_taizai alter kanri_no type numeric"))
             Assert.Equal("numeric", Exec("select data_type from information_schema.columns where table_name = 'v_taizai' and column_name = 'kanri_no'"))
+            ' A failed statement leaves the view as it was and the caller's connection open.
+            openDB()
+            Using dialogs As New Dialogs()
+                Assert.False(IsSynonym("TRN_RYOSYU_TAIZAI", "alter table trn_ryosyu_taizai alter kanri_no type no_such_type"))
+                Assert.Single(dialogs.Messages)
+            End Using
+            Assert.Equal(1, GINT_STATE)
+            closeDB()
+            Assert.Contains("kanri_no > ", CStr(Exec("select pg_get_viewdef('v_taizai')")))
             GSTR_DBUSER = "DORNEVIA"
             Assert.True(IsSynonym("MST_KOKYAKU"))
         Finally
