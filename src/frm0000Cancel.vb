@@ -7,7 +7,7 @@ Public Class frm0000Cancel
     ''' <summary>
     ''' Set only at load. It decides whether postcode and address are queried and shown.
     ''' </summary>
-    Dim blza As Boolean = False
+    Dim blZipAddress As Boolean = False
 
     ''' <summary>
     ''' Label1 names the date that the range applies to.
@@ -41,7 +41,7 @@ Public Class frm0000Cancel
 
             ' Comparing in upper case makes the user-name match case-insensitive.
             If GSTR_DBUSER.ToUpper = "MIVETIX" Then
-                blza = True
+                blZipAddress = True
             End If
 
         Catch ex As Exception
@@ -76,7 +76,7 @@ Public Class frm0000Cancel
             strsel &= "     cgh.henko_naiyo, "
             strsel &= "     kih.kokyaku_code, "
             strsel &= "     kih.kokyaku_name2, "
-            If blza Then
+            If blZipAddress Then
                 strsel &= "     kok.zip_code,"
                 strsel &= "     coalesce(kok.address1,'') || coalesce(kok.address2,'') as address,"
             End If
@@ -186,7 +186,7 @@ Public Class frm0000Cancel
             strsel &= "     kih.kokyaku_name2, "
             ' Must match the columns added under the same flag in the select list, or the grouping
             ' fails.
-            If blza Then
+            If blZipAddress Then
                 strsel &= "     kok.zip_code,"
                 strsel &= "     coalesce(kok.address1,'') || coalesce(kok.address2,'') ,"
             End If
@@ -231,7 +231,7 @@ Public Class frm0000Cancel
             Call setColumnStyle(dg1, "kokyaku_code", "顧客コード", GetType(String), 10, "", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "kokyaku_name2", "顧客名", GetType(String), 10, "", CType(-1, TextAlignEnum))
             ' These columns exist in the result only when the flag added them to the query.
-            If blza Then
+            If blZipAddress Then
                 Call setColumnStyle(dg1, "zip_code", "郵便番号", GetType(String), 10, "", CType(-1, TextAlignEnum))
                 Call setColumnStyle(dg1, "address", "住所", GetType(String), 10, "", CType(-1, TextAlignEnum))
             End If

@@ -92,8 +92,8 @@ Partial Public Module mdlDBUtil
 
                     If strTableName = "MST_HEYA" And strFieldName(insCnt) = "DISP_INDEX_COL" Then
 
-                        Dim dblRow As Integer = 1
-                        Dim dblCol As Integer = 1
+                        Dim intRow As Integer = 1
+                        Dim intCol As Integer = 1
                         Dim dtsBuf As DataSet
                         Dim inti2 As Integer
 
@@ -114,16 +114,16 @@ Partial Public Module mdlDBUtil
                         ' already exist.
                         For inti2 = 0 To dtsBuf.Tables("MST_HEYA").Rows.Count - 1
                             strSQL = "update MST_HEYA set "
-                            strSQL = strSQL & "DISP_INDEX_ROW=" & dblRow & ","
-                            strSQL = strSQL & "DISP_INDEX_COL=" & dblCol
+                            strSQL = strSQL & "DISP_INDEX_ROW=" & intRow & ","
+                            strSQL = strSQL & "DISP_INDEX_COL=" & intCol
                             strSQL = strSQL & " where HEYA_NO=" & dtsBuf.Tables("MST_HEYA").Rows(inti2).Item("HEYA_NO")
                             gcmd.CommandText = strSQL
                             gcmd.ExecuteNonQuery()
-                            If dblCol = ginHeyaIndColMax Then
-                                dblRow = dblRow + 1
-                                dblCol = 1
+                            If intCol = ginHeyaIndColMax Then
+                                intRow = intRow + 1
+                                intCol = 1
                             Else
-                                dblCol = dblCol + 1
+                                intCol = intCol + 1
                             End If
                         Next
                         dtsBuf.Dispose()

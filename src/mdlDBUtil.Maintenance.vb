@@ -186,12 +186,12 @@ Partial Public Module mdlDBUtil
         Dim i As Integer
         Dim strSQLstring As String
 
-        Dim da As DataSet
+        Dim ds As DataSet
         Dim intState As Integer
 
         intState = GINT_STATE
 
-        da = New DataSet
+        ds = New DataSet
 
         Try
 
@@ -242,9 +242,9 @@ Partial Public Module mdlDBUtil
             strSQLstring = "select * from MST_HOLIDAY"
             strSQLstring = strSQLstring & " where KUBUN_CODE = 1"
             gadp.SelectCommand.CommandText = strSQLstring
-            gadp.Fill(da, "MST_HOLIDAY")
+            gadp.Fill(ds, "MST_HOLIDAY")
 
-            For i = 0 To da.Tables("MST_HOLIDAY").Rows.Count - 1
+            For i = 0 To ds.Tables("MST_HOLIDAY").Rows.Count - 1
 
                 strSQLstring = "update TRN_RYOSYU_KIHON set "
                 strSQLstring = strSQLstring & "KYUJITU_KBN = 1"
@@ -252,7 +252,7 @@ Partial Public Module mdlDBUtil
                 ' For stays spanning days, a holiday flags the row when departure falls on the
                 ' holiday itself. The date is written as yyyy/MM/dd with gstrDT on both sides.
                 strSQLstring = strSQLstring & " and SYUPPATU_DT = " & gstrDT
-                strSQLstring = strSQLstring & CDate(da.Tables("MST_HOLIDAY").Rows(i).Item("HOLIDAY_DATE")).ToString("yyyy/MM/dd") & gstrDT
+                strSQLstring = strSQLstring & CDate(ds.Tables("MST_HOLIDAY").Rows(i).Item("HOLIDAY_DATE")).ToString("yyyy/MM/dd") & gstrDT
                 gcmd.CommandText = strSQLstring
                 gcmd.ExecuteNonQuery()
 
@@ -263,7 +263,7 @@ Partial Public Module mdlDBUtil
 
                 ' For same-day stays the match is one day earlier: a holiday on day D flags a row
                 ' departing on D-1. This mirrors the Saturday and Sunday split above.
-                strSQLstring = strSQLstring & DateAdd(DateInterval.Day, -1, CDate(da.Tables("MST_HOLIDAY").Rows(i).Item("HOLIDAY_DATE"))).ToString("yyyy/MM/dd") & gstrDT
+                strSQLstring = strSQLstring & DateAdd(DateInterval.Day, -1, CDate(ds.Tables("MST_HOLIDAY").Rows(i).Item("HOLIDAY_DATE"))).ToString("yyyy/MM/dd") & gstrDT
                 gcmd.CommandText = strSQLstring
                 gcmd.ExecuteNonQuery()
 
@@ -271,22 +271,22 @@ Partial Public Module mdlDBUtil
 
             ' Clearing before the second Fill keeps the KUBUN_CODE = 1 rows from being looped
             ' again and stamped with 2.
-            da.Tables("MST_HOLIDAY").Clear()
+            ds.Tables("MST_HOLIDAY").Clear()
 
             strSQLstring = "select * from MST_HOLIDAY"
             strSQLstring = strSQLstring & " where KUBUN_CODE = 2"
             gadp.SelectCommand.CommandText = strSQLstring
-            gadp.Fill(da, "MST_HOLIDAY")
+            gadp.Fill(ds, "MST_HOLIDAY")
 
             ' This loop runs after the KUBUN_CODE = 1 loop, so a date in both groups ends up as 2.
             ' Swapping the loops would leave it as 1.
-            For i = 0 To da.Tables("MST_HOLIDAY").Rows.Count - 1
+            For i = 0 To ds.Tables("MST_HOLIDAY").Rows.Count - 1
 
                 strSQLstring = "update TRN_RYOSYU_KIHON set "
                 strSQLstring = strSQLstring & "KYUJITU_KBN = 2"
                 strSQLstring = strSQLstring & " where SYUPPATU_DT > TOTYAKU_DT"
                 strSQLstring = strSQLstring & " and SYUPPATU_DT = " & gstrDT
-                strSQLstring = strSQLstring & CDate(da.Tables("MST_HOLIDAY").Rows(i).Item("HOLIDAY_DATE")).ToString("yyyy/MM/dd") & gstrDT
+                strSQLstring = strSQLstring & CDate(ds.Tables("MST_HOLIDAY").Rows(i).Item("HOLIDAY_DATE")).ToString("yyyy/MM/dd") & gstrDT
                 gcmd.CommandText = strSQLstring
                 gcmd.ExecuteNonQuery()
 
@@ -295,13 +295,13 @@ Partial Public Module mdlDBUtil
                 strSQLstring = strSQLstring & " where SYUPPATU_DT = TOTYAKU_DT"
                 strSQLstring = strSQLstring & " and SYUPPATU_DT = " & gstrDT
 
-                strSQLstring = strSQLstring & DateAdd(DateInterval.Day, -1, CDate(da.Tables("MST_HOLIDAY").Rows(i).Item("HOLIDAY_DATE"))).ToString("yyyy/MM/dd") & gstrDT
+                strSQLstring = strSQLstring & DateAdd(DateInterval.Day, -1, CDate(ds.Tables("MST_HOLIDAY").Rows(i).Item("HOLIDAY_DATE"))).ToString("yyyy/MM/dd") & gstrDT
                 gcmd.CommandText = strSQLstring
                 gcmd.ExecuteNonQuery()
 
             Next
 
-            da.Dispose()
+            ds.Dispose()
 
             If intState = 0 Then
                 Call closeDB()

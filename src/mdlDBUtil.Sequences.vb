@@ -421,7 +421,7 @@ Partial Module mdlDBUtil
     '　引数：
     '　戻値：
     '****************************************************************
-    Public Function DropSeq(ByVal strSeqName) As Boolean
+    Public Function DropSeq(ByVal strSeqName As String) As Boolean
         Dim strSQL As String
 
         ' Every error is swallowed here, including the error for a sequence that does not exist
@@ -451,10 +451,9 @@ Partial Module mdlDBUtil
     '　引数：
     '　戻値：
     '****************************************************************
-    Public Function CreateSeq(ByVal strSeqNameas As String, ByVal strTrnName As String, ByVal strIDName As String, Optional ByVal blIncrement As Boolean = True, Optional ByVal intCacheSize As Integer = 1) As Boolean
-        ' Despite its prefix, this is an Integer, and it receives the result of late-bound
-        ' arithmetic on the scalar.
-        Dim dblSeq As Integer
+    Public Function CreateSeq(ByVal strSeqName As String, ByVal strTrnName As String, ByVal strIDName As String, Optional ByVal blIncrement As Boolean = True, Optional ByVal intCacheSize As Integer = 1) As Boolean
+        ' Receives the result of late-bound arithmetic on the scalar.
+        Dim intSeq As Integer
         Dim varResult As Object
         Dim strSQL As String
 
@@ -477,7 +476,7 @@ Partial Module mdlDBUtil
                     strSQL = strSQL & " and not KOKYAKU_CODE like '%-%'"    '20130601　お客様番号の数値以外の場合
                     ' Codes with a hyphen and codes of 10 or more characters are left out. The
                     ' remaining codes have at most 9 digits, so the maximum is at most 999,999,999
-                    ' and still fits the Integer in dblSeq.
+                    ' and still fits the Integer in intSeq.
                     strSQL = strSQL & " and length(KOKYAKU_CODE) < 10"      '20130604　お客様番号が外国人の場合を考慮
 
                     ' For user ID 32, only codes whose numeric value is below 999999 count toward
@@ -500,18 +499,18 @@ Partial Module mdlDBUtil
                         ' maximum of 41 gives "start with 42". If the value does not fit in an
                         ' Integer, the exception is caught, ERMS reports it, and the function
                         ' returns False.
-                        dblSeq = varResult + 1
+                        intSeq = varResult + 1
                     Else
                         ' max() returns NULL for an empty table, or when every value is NULL, so
                         ' the sequence then starts at 1.
-                        dblSeq = 1
+                        intSeq = 1
                     End If
                     ' The NOCACHE form is used only when GINT_DBMODE is 1 and the cache size is 1.
                     ' Every other combination gets an explicit "cache n" clause.
                     If GINT_DBMODE = 1 And intCacheSize = 1 Then
-                        strSQL = "create sequence " & strSeqNameas & " increment by 1 start with " & dblSeq & " nocache"
+                        strSQL = "create sequence " & strSeqName & " increment by 1 start with " & intSeq & " nocache"
                     Else
-                        strSQL = "create sequence " & strSeqNameas & " increment by 1 start with " & dblSeq & " cache " & intCacheSize
+                        strSQL = "create sequence " & strSeqName & " increment by 1 start with " & intSeq & " cache " & intCacheSize
                     End If
                     .CommandText = strSQL
                     ' ExecuteScalar runs the create statement, and its result is not used.
@@ -527,14 +526,14 @@ Partial Module mdlDBUtil
                     ' getting the Min Value
                     varResult = .ExecuteScalar()
                     If Not IsDBNull(varResult) Then
-                        dblSeq = varResult
+                        intSeq = varResult
                     Else
-                        dblSeq = -1
+                        intSeq = -1
                     End If
                     If GINT_DBMODE = 1 And intCacheSize = 1 Then
-                        strSQL = "create sequence " & strSeqNameas & " increment by -1 start with " & dblSeq & " nocache"
+                        strSQL = "create sequence " & strSeqName & " increment by -1 start with " & intSeq & " nocache"
                     Else
-                        strSQL = "create sequence " & strSeqNameas & " increment by -1 start with " & dblSeq & " cache " & intCacheSize
+                        strSQL = "create sequence " & strSeqName & " increment by -1 start with " & intSeq & " cache " & intCacheSize
                     End If
                     .CommandText = strSQL
                     varResult = .ExecuteScalar()

@@ -23,8 +23,8 @@ Partial Public Module mdlDBUtil
         ' Nothing.
         Try
             Dim intCh As Integer
-            Dim strKana1 As String
-            Dim strKana2 As String
+            Dim strPercentPattern As String
+            Dim strAsteriskPattern As String
             Dim wkSearchTel As String
             ' Starting with a false term lets every match be added as " or ...". With no fields
             ' and no contact match the result is "(1 = 0 )", which matches no rows.
@@ -52,23 +52,23 @@ Partial Public Module mdlDBUtil
             ' "1%2%3" and "1*2*3", which match "1-2-3". Both patterns are added so either wildcard
             ' convention matches.
             If (GINT_DBMODE = eyDBMode.INTEGRATED_MODE) Or (booMDBPalcard = True) Then 'INTEGRATED_MODE
-                strKana1 = ""
-                strKana2 = ""
+                strPercentPattern = ""
+                strAsteriskPattern = ""
                 ' Empty input leaves both patterns empty, so only empty column values match.
                 For intCh = 1 To Len(wkSearchTel)
                     If intCh = Len(wkSearchTel) Then
-                        strKana1 = strKana1 & Mid(wkSearchTel, intCh, 1)
-                        strKana2 = strKana2 & Mid(wkSearchTel, intCh, 1)
+                        strPercentPattern = strPercentPattern & Mid(wkSearchTel, intCh, 1)
+                        strAsteriskPattern = strAsteriskPattern & Mid(wkSearchTel, intCh, 1)
                     Else
-                        strKana1 = strKana1 & Mid(wkSearchTel, intCh, 1) & "%"
-                        strKana2 = strKana2 & Mid(wkSearchTel, intCh, 1) & "*"
+                        strPercentPattern = strPercentPattern & Mid(wkSearchTel, intCh, 1) & "%"
+                        strAsteriskPattern = strAsteriskPattern & Mid(wkSearchTel, intCh, 1) & "*"
                     End If
                 Next
                 For intCh = 0 To strFields.Length - 1
                     '2017/03/31 連絡先　TEL・FAX追加
                     strRet += " or "
-                    strRet += strFields(intCh) & " like '" & strKana1 & "'"
-                    strRet += " or " & strFields(intCh) & " like '" & strKana2 & "'"
+                    strRet += strFields(intCh) & " like '" & strPercentPattern & "'"
+                    strRet += " or " & strFields(intCh) & " like '" & strAsteriskPattern & "'"
                 Next
             Else
                 For intCh = 0 To strFields.Length - 1

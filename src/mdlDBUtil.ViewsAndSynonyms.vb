@@ -520,8 +520,8 @@ Partial Public Module mdlDBUtil
         Dim i As Integer
         Dim str As String
         Dim strKugire As String
-        Dim strhankaku As String
-        Dim strzenkaku As String
+        Dim strAsteriskPattern As String
+        Dim strPercentPattern As String
 
         Try
             'スペースを取る
@@ -532,24 +532,24 @@ Partial Public Module mdlDBUtil
             ' Empty input after trimming yields like '%%', which matches every non-null value.
             If GINT_DBMODE = 0 Then
                 'OLEDBの場合はマッチングの場合はLIKE演算子を利用
-                strzenkaku = ""
-                strhankaku = ""
+                strPercentPattern = ""
+                strAsteriskPattern = ""
                 ' Mode 0 puts a wildcard between characters so stored values with spaces still
                 ' match. "ABC" becomes "A%B%C" and "A*B*C".
                 For i = 1 To Len(str)
                     If (i = Len(str)) Then
-                        strzenkaku = strzenkaku & Mid(str, i, 1)
-                        strhankaku = strhankaku & Mid(str, i, 1)
+                        strPercentPattern = strPercentPattern & Mid(str, i, 1)
+                        strAsteriskPattern = strAsteriskPattern & Mid(str, i, 1)
                     Else
-                        strzenkaku = strzenkaku & Mid(str, i, 1) & "%"
-                        strhankaku = strhankaku & Mid(str, i, 1) & "*"
+                        strPercentPattern = strPercentPattern & Mid(str, i, 1) & "%"
+                        strAsteriskPattern = strAsteriskPattern & Mid(str, i, 1) & "*"
                     End If
                 Next
                 strKugire = "("
-                strKugire = strKugire & strFields & " like '%" & strzenkaku.Replace("'", "''") & "%'"
+                strKugire = strKugire & strFields & " like '%" & strPercentPattern.Replace("'", "''") & "%'"
                 ' The second form uses * so the same text matches where the engine expects that
                 ' wildcard instead of %.
-                strKugire = strKugire & " or " & strFields & " like '*" & strhankaku.Replace("'", "''") & "*'"
+                strKugire = strKugire & " or " & strFields & " like '*" & strAsteriskPattern.Replace("'", "''") & "*'"
                 strKugire = strKugire & ")"
             Else
 

@@ -308,7 +308,7 @@ Module mdlUtl
                               ByVal TypType As System.Type, _
                               ByVal intWidth As Integer, _
                               Optional ByVal strFormat As String = "", _
-                              Optional ByVal c1Aligin As C1.Win.C1FlexGrid.TextAlignEnum = _
+                              Optional ByVal c1Align As C1.Win.C1FlexGrid.TextAlignEnum = _
                                CType(-1, C1.Win.C1FlexGrid.TextAlignEnum))
 
         Try
@@ -339,7 +339,7 @@ Module mdlUtl
             End If
             ' -1 means no alignment was given, so one is chosen from the type name: DateTime gives
             ' "DATETIME" and is centered, strings align left, and all other types align right.
-            If c1Aligin = CType(-1, C1.Win.C1FlexGrid.TextAlignEnum) Then
+            If c1Align = CType(-1, C1.Win.C1FlexGrid.TextAlignEnum) Then
                 strTypeName = TypType.Name.ToUpper
                 Select Case strTypeName
                     Case "DATETIME", "DATE"
@@ -350,7 +350,7 @@ Module mdlUtl
                         c1Col.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
                 End Select
             Else
-                c1Col.TextAlign = c1Aligin
+                c1Col.TextAlign = c1Align
             End If
 
         Catch ex As Exception
