@@ -243,7 +243,7 @@ Public Class frm0000Cancel
             Call setColumnStyle(dg1, "gyosya_name", "業者", GetType(String), 10, "", CType(-1, TextAlignEnum))
             ' The room-night figure covers the whole stay even when amounts are limited to the
             ' use-date range. In that mode it gets width 0, like the code columns.
-            Call setColumnStyle(dg1, "heyasu", "部屋数", GetType(Integer), CInt(IIf(RadioButton2.Checked, 0, 10)), "#,###", CType(-1, TextAlignEnum))
+            Call setColumnStyle(dg1, "heyasu", "部屋数", GetType(Integer), If(RadioButton2.Checked, 0, 10), "#,###", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "ninzu", "人数", GetType(Integer), 10, "#,###", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "kingaku", "金額", GetType(Integer), 10, "#,###", CType(-1, TextAlignEnum))
             Call setColumnStyle(dg1, "rakingaku", "裸金額", GetType(Integer), 10, "#,###", CType(-1, TextAlignEnum))

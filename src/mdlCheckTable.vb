@@ -3,7 +3,6 @@ Partial Module mdlCheckTable
     Public Sub CheckView(ByVal strViewName As String)
         Dim str As String
         Dim oldState As Integer
-        Dim ex As Exception
 
         ' Remember whether the connection was closed, so it is opened and closed here only in that
         ' case and a caller's open connection stays open.
@@ -56,8 +55,7 @@ Partial Module mdlCheckTable
                 closeDB()
             End If
 
-        Catch exp As Exception
-            ex = exp
+        Catch ex As Exception
             If oldState = 0 Then closeDB()
             ERMS(ex, "", True)
 

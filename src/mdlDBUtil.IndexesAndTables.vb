@@ -34,7 +34,7 @@ Partial Public Module mdlDBUtil
         ' Taken before openDB so that closeDB at the end runs only when this routine opened the
         ' connection itself. A connection already open on entry is left as found.
         Dim intState As Integer = GINT_STATE
-        Dim wTotalRows As Integer
+        Dim intStart As Integer
 
         '-------------------------------------
         '  例外処理 開始
@@ -98,8 +98,8 @@ Partial Public Module mdlDBUtil
                         ' start characters, which drops the closing ")". For "X (a, b)": "(" is at
                         ' 3, so start is 4 and length is 8-4=4, giving "a, b", then "a,b" once
                         ' spaces are removed.
-                        wTotalRows = InStr(CStr(ds.Tables("INDEX_LIST").Rows(intTemp).Item("column_name")), "(") + 1
-                        ds.Tables("INDEX_LIST").Rows(intTemp).Item("column_name") = Mid(CStr(ds.Tables("INDEX_LIST").Rows(intTemp).Item("column_name")), wTotalRows, Len(ds.Tables("INDEX_LIST").Rows(intTemp).Item("column_name")) - wTotalRows).Replace(" ", "")
+                        intStart = InStr(CStr(ds.Tables("INDEX_LIST").Rows(intTemp).Item("column_name")), "(") + 1
+                        ds.Tables("INDEX_LIST").Rows(intTemp).Item("column_name") = Mid(CStr(ds.Tables("INDEX_LIST").Rows(intTemp).Item("column_name")), intStart, Len(ds.Tables("INDEX_LIST").Rows(intTemp).Item("column_name")) - intStart).Replace(" ", "")
                     Next intTemp
                     dt = ds.Tables("INDEX_LIST")
 
@@ -185,7 +185,7 @@ Partial Public Module mdlDBUtil
                 Call checkIndexSub(dt, "MT_TELEPHONE", "BRANCH_NUM", "T_MT_TELEPHONE_PK")
                 Call checkIndexSub(dt, "MT_TELEPHONE", "SEARCH_TEL", "SEARCH_TEL_INDEX")
                 Call checkIndexSub(dt, "MST_YUBIN", "PC", "IDX_MST_YUBIN")
-            ElseIf GINT_DBMODE = 3 Then
+            ElseIf GINT_DBMODE = eyDBMode.POSTGRESQL Then
                 ' On PostgreSQL column_name holds the whole column list with spaces removed. A
                 ' composite index is matched only when its columns are passed comma-joined, in
                 ' index order, with no spaces.
@@ -320,7 +320,7 @@ Partial Public Module mdlDBUtil
             ' skipped when IsSynonym returns True, and Exit Sub keeps the general path below from
             ' also running.
             If gintUserID = 15 Then
-                If GINT_DBMODE = 3 Then
+                If GINT_DBMODE = eyDBMode.POSTGRESQL Then
 
 
                     strTableName = strTableName.ToLower()
@@ -348,7 +348,7 @@ Partial Public Module mdlDBUtil
             '-------------------------------------
             '   インデックス定義の存在確認
             '-------------------------------------
-            If GINT_DBMODE = 3 Then
+            If GINT_DBMODE = eyDBMode.POSTGRESQL Then
 
                 ' PostgreSQL folds unquoted identifiers to lower case, and that is how pg_indexes
                 ' reports them, so names are lowered before the lookup and the create.

@@ -39,7 +39,7 @@ Partial Public Module mdlDBUtil
 
                 '発着日が同一の場合
                 strSQLstring = "update TRN_RYOSYU_KIHON set "
-                If GINT_DBMODE = 0 Then
+                If GINT_DBMODE = eyDBMode.INTEGRATED_MODE Then
                     ' Example: a same-day stay departing on day D is posted on D+1.
                     strSQLstring = strSQLstring & "KEIJO_DT = dateadd('d',1,SYUPPATU_DT),"
                 Else
@@ -53,7 +53,7 @@ Partial Public Module mdlDBUtil
                 '発着日が同一でない場合
 
                 strSQLstring = "update TRN_RYOSYU_KIHON set "
-                If GINT_DBMODE = 0 Then
+                If GINT_DBMODE = eyDBMode.INTEGRATED_MODE Then
                     ' Example: a departure on the 10th of a longer stay is posted on the 9th.
                     strSQLstring = strSQLstring & "KEIJO_DT = dateadd('d',-1,SYUPPATU_DT),"
                 Else
@@ -210,14 +210,14 @@ Partial Public Module mdlDBUtil
             strSQLstring = "update TRN_RYOSYU_KIHON set "
             strSQLstring = strSQLstring & "KYUJITU_KBN = 1"
             strSQLstring = strSQLstring & " where SYUPPATU_DT > TOTYAKU_DT"
-            If GINT_DBMODE = 0 Then
+            If GINT_DBMODE = eyDBMode.INTEGRATED_MODE Then
                 ' Access weekday uses Sunday = 1 by default, so this matches a Sunday departure.
                 strSQLstring = strSQLstring & " and weekday(SYUPPATU_DT) = 1"
             ElseIf GINT_DBMODE = 1 Then
                 ' Oracle's 'D' number follows the session territory, so 1 means Sunday only where
                 ' the week starts on Sunday.
                 strSQLstring = strSQLstring & " and to_char(SYUPPATU_DT,'D') = 1"
-            ElseIf GINT_DBMODE = 3 Then
+            ElseIf GINT_DBMODE = eyDBMode.POSTGRESQL Then
                 strSQLstring = strSQLstring & " and to_char(SYUPPATU_DT,'Dy') = 'Sun'"
             End If
 
@@ -227,13 +227,13 @@ Partial Public Module mdlDBUtil
             strSQLstring = "update TRN_RYOSYU_KIHON set "
             strSQLstring = strSQLstring & "KYUJITU_KBN = 1"
             strSQLstring = strSQLstring & " where SYUPPATU_DT = TOTYAKU_DT"
-            If GINT_DBMODE = 0 Then
+            If GINT_DBMODE = eyDBMode.INTEGRATED_MODE Then
                 ' Same-day stays are flagged on a Saturday departure, one day earlier than the
                 ' Sunday rule for longer stays.
                 strSQLstring = strSQLstring & " and weekday(SYUPPATU_DT) = 7"
             ElseIf GINT_DBMODE = 1 Then
                 strSQLstring = strSQLstring & " and to_char(SYUPPATU_DT,'D') = 7"
-            ElseIf GINT_DBMODE = 3 Then
+            ElseIf GINT_DBMODE = eyDBMode.POSTGRESQL Then
                 strSQLstring = strSQLstring & " and to_char(SYUPPATU_DT,'Dy') = 'Sat'"
             End If
             gcmd.CommandText = strSQLstring
@@ -353,7 +353,7 @@ Partial Public Module mdlDBUtil
                     End If
                     Return
                 Case Else
-                    If GINT_DBMODE = 0 Then       '--接続先:ACCESSの時
+                    If GINT_DBMODE = eyDBMode.INTEGRATED_MODE Then       '--接続先:ACCESSの時
                         strSQL = "alter table " & strTable
                         ' Access has no sized text type here, so the column becomes memo and
                         ' intSize is unused.

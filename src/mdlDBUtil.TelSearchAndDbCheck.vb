@@ -156,78 +156,62 @@ Partial Public Module mdlDBUtil
         Dim fldName() As String
         Dim fldTYP() As String
         Try
-            Dim flds() As String
-
-            flds = {"SEX_AD_CH_KBN", _
+            fldName = {"SEX_AD_CH_KBN", _
              "RYORI_RANK"}
-            fldName = flds
-            ' A new array is assigned rather than the old one being changed, so fldName still
-            ' refers to the name list.
-            flds = New String() {"Int", _
+            fldTYP = New String() {"Int", _
                     "Int"}
 
-            fldTYP = flds
             Call ColExistAdd("TRN_RYOSYU_MEISAI", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_MEISAI_REV", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_TAIZAI", fldName, fldTYP)
             Call ColExistAdd("WRK_PRT_RYOSYU_MEISAI", fldName, fldTYP)
 
-            flds = {"WARIBIKI_RITU", _
+            fldName = {"WARIBIKI_RITU", _
                      "WARIBIKI_TANKA", _
                      "WARIBIKI_KINGAKU", _
                      "RYOSYU_INDEX"}
-            fldName = flds
-            flds = New String() {"Int", _
+            fldTYP = New String() {"Int", _
                      "Int", _
                      "Int", _
                      "Int"}
-            fldTYP = flds
             Call ColExistAdd("TRN_RYOSYU_MEISAI", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_MEISAI_REV", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_TAIZAI", fldName, fldTYP)
             Call ColExistAdd("WRK_PRT_RYOSYU_MEISAI", fldName, fldTYP)
 
             ' TRN_YOYAKU_MEISAI takes the three discount columns without RYOSYU_INDEX.
-            flds = {"WARIBIKI_RITU", _
+            fldName = {"WARIBIKI_RITU", _
                      "WARIBIKI_TANKA", _
                      "WARIBIKI_KINGAKU"}
-            fldName = flds
-            flds = New String() {"Int", _
+            fldTYP = New String() {"Int", _
                     "Int", _
                     "Int"}
-            fldTYP = flds
             Call ColExistAdd("TRN_YOYAKU_MEISAI", fldName, fldTYP)
 
-            flds = {"PACK_CODE", _
+            fldName = {"PACK_CODE", _
                      "SET_CODE", _
                      "RIYO_KBN_MEISAI", _
                      "SEIKYU_KBN", _
                      "SEIKYU_CODE"}
-            fldName = flds
-            flds = New String() {"Int", _
+            fldTYP = New String() {"Int", _
                     "Int", _
                     "Int", _
                     "Int", _
                     "Int"}
-            fldTYP = flds
             Call ColExistAdd("TRN_YOYAKU_MEISAI", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_MEISAI", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_MEISAI_REV", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_TAIZAI", fldName, fldTYP)
             Call ColExistAdd("WRK_PRT_RYOSYU_MEISAI", fldName, fldTYP)
 
-            flds = {"KEIRO_CODE"}
-            fldName = flds
-            flds = New String() {"Int"}
-            fldTYP = flds
+            fldName = {"KEIRO_CODE"}
+            fldTYP = New String() {"Int"}
             Call ColExistAdd("TRN_RYOSYU_KIHON", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_KIHON_REV", fldName, fldTYP)
             Call ColExistAdd("WRK_PRT_RYOSYU_KIHON", fldName, fldTYP)
 
-            flds = {"KOKYAKU_NAME_KANA"}
-            fldName = flds
-            flds = New String() {"String"}
-            fldTYP = flds
+            fldName = {"KOKYAKU_NAME_KANA"}
+            fldTYP = New String() {"String"}
             Call ColExistAdd("TRN_RYOSYU_KIHON", fldName, fldTYP)
             Call ColExistAdd("TRN_YOYAKU_KIHON", fldName, fldTYP)
             Call ColExistAdd("TRN_RYOSYU_KIHON_REV", fldName, fldTYP)

@@ -530,7 +530,7 @@ Partial Public Module mdlDBUtil
             str = Trim(str.Replace("　", ""))
 
             ' Empty input after trimming yields like '%%', which matches every non-null value.
-            If GINT_DBMODE = 0 Then
+            If GINT_DBMODE = eyDBMode.INTEGRATED_MODE Then
                 'OLEDBの場合はマッチングの場合はLIKE演算子を利用
                 strPercentPattern = ""
                 strAsteriskPattern = ""
